@@ -1,6 +1,3 @@
-' The stand-ins in stubs/ keep process-wide state, so test classes run one after another.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 Public Class StructureTests
 
     <Fact>
