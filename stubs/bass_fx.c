@@ -72,7 +72,8 @@ static struct rec *of_kind(int handle, int kind)
     return r && r->kind == kind ? r : NULL;
 }
 
-/* The channel of bass that handle names; NULL with NODECODE for a tempo or reverse handle. */
+/* The channel of bass that handle names; NULL with NODECODE for a tempo or reverse handle, and
+   with HANDLE for an unknown one. */
 static const struct stub_chan *decoding(int handle)
 {
     const struct stub_chan *c = stub_chan_get(handle);
@@ -113,10 +114,17 @@ int BASS_FX_DSP_Set(int handle, int fx, int priority)
     OK(1);
 }
 
-static struct rec *with_par(int handle, int fx)
+/* The record of handle when effect fx is set on it. */
+static struct rec *with_fx(int handle, int fx)
 {
     struct rec *r = known(handle);
-    return r && fx >= 0 && fx < NFX && r->dsp >> fx & 1 && par_size[fx] ? r : NULL;
+    return r && fx >= 0 && fx < NFX && r->dsp >> fx & 1 ? r : NULL;
+}
+
+static struct rec *with_par(int handle, int fx)
+{
+    struct rec *r = with_fx(handle, fx);
+    return r && par_size[fx] ? r : NULL;
 }
 
 int BASS_FX_DSP_SetParameters(int handle, int fx, const void *par)
@@ -137,15 +145,15 @@ int BASS_FX_DSP_GetParameters(int handle, int fx, void *par)
 
 int BASS_FX_DSP_Reset(int handle, int fx)
 {
-    struct rec *r = known(handle);
-    if (!r || fx < 0 || fx >= NFX || !(r->dsp >> fx & 1)) FAIL(FX_HANDLE, 0);
+    struct rec *r = with_fx(handle, fx);
+    if (!r) FAIL(FX_HANDLE, 0);
     OK(1);
 }
 
 int BASS_FX_DSP_Remove(int handle, int fx)
 {
-    struct rec *r = known(handle);
-    if (!r || fx < 0 || fx >= NFX || !(r->dsp >> fx & 1)) FAIL(FX_HANDLE, 0);
+    struct rec *r = with_fx(handle, fx);
+    if (!r) FAIL(FX_HANDLE, 0);
     r->dsp &= ~(1u << fx);
     memset(r->par[fx], 0, sizeof r->par[fx]);
     OK(1);
