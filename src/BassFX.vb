@@ -26,10 +26,10 @@ Public Class BassFX
     End Function
 
     ''' <summary>
-    ''' The par argument is passed ByRef, so native code gets a pointer to it. With this overload
-    ''' that is a pointer to the IntPtr variable itself, not to the address the IntPtr holds.
+    ''' The par argument is passed ByVal, so native code gets the address the IntPtr holds: the
+    ''' caller's unmanaged buffer of parameters.
     ''' </summary>
-    <System.Runtime.InteropServices.DllImport("bass_fx.dll")> Shared Function BASS_FX_DSP_SetParameters(ByVal handle As Integer, ByVal dsp_fx As DSPFX, ByRef par As IntPtr) As Integer
+    <System.Runtime.InteropServices.DllImport("bass_fx.dll")> Shared Function BASS_FX_DSP_SetParameters(ByVal handle As Integer, ByVal dsp_fx As DSPFX, ByVal par As IntPtr) As Integer
     End Function
     ''' <summary>
     ''' Overload resolution picks only the structure type. Nothing here checks that dsp_fx names the
@@ -65,9 +65,9 @@ Public Class BassFX
     End Function
 
     ''' <summary>
-    ''' Same pointer rule as the IntPtr SetParameters overload.
+    ''' Same pointer rule as the IntPtr SetParameters overload: native code fills the caller's buffer.
     ''' </summary>
-    <System.Runtime.InteropServices.DllImport("bass_fx.dll")> Shared Function BASS_FX_DSP_GetParameters(ByVal handle As Integer, ByVal dsp_fx As DSPFX, ByRef par As IntPtr) As Integer
+    <System.Runtime.InteropServices.DllImport("bass_fx.dll")> Shared Function BASS_FX_DSP_GetParameters(ByVal handle As Integer, ByVal dsp_fx As DSPFX, ByVal par As IntPtr) As Integer
     End Function
     ''' <summary>
     ''' ByRef lets the native call fill the caller's structure in place. Pass a variable: an
