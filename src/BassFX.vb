@@ -476,8 +476,7 @@ Public Class BassFX
     ''' as (1000, 0).
     ''' </summary>
     Public Function BASS_FX_ReverseSetPosition(ByVal chan As Integer, ByVal pos As Integer) As Integer
-        Dim ret As Integer = BASS_FX_ReverseSetPosition64(chan, pos, 0)
-        Return ret
+        Return BASS_FX_ReverseSetPosition64(chan, pos, 0)
     End Function
 
 End Class
