@@ -141,14 +141,14 @@ Public Class BassFX
     ''' name free for the wrapper below. pos carries the low 32 bits of the position and poshigh the
     ''' high 32 bits.
     ''' </summary>
-    <System.Runtime.InteropServices.DllImport("bass_fx.dll", EntryPoint:="BASS_FX_ReverseSetPosition")> Shared Function BASS_FX_ReverseSetPosition64(ByVal chan As Integer, ByVal [pos] As Integer, ByVal poshigh As Integer) As Bass.BassBool
+    <System.Runtime.InteropServices.DllImport("bass_fx.dll", EntryPoint:="BASS_FX_ReverseSetPosition")> Shared Function BASS_FX_ReverseSetPosition64(ByVal chan As Integer, ByVal pos As Integer, ByVal poshigh As Integer) As Bass.BassBool
     End Function
 
     <System.Runtime.InteropServices.DllImport("bass_fx.dll")> Shared Sub BASS_FX_ReverseFree(ByVal chan As Integer)
     End Sub
 
     'DllImportBPM
-    <System.Runtime.InteropServices.DllImport("bass_fx.dll")> Shared Function BASS_FX_BPM_DecodeGet(ByVal chan As Integer, ByVal StartSec As Single, ByVal EndSec As Single, ByVal MinMaxBPM As Integer, ByVal flags As Integer, ByVal proc As [BPM_Process]) As Single
+    <System.Runtime.InteropServices.DllImport("bass_fx.dll")> Shared Function BASS_FX_BPM_DecodeGet(ByVal chan As Integer, ByVal StartSec As Single, ByVal EndSec As Single, ByVal MinMaxBPM As Integer, ByVal flags As Integer, ByVal proc As BPM_Process) As Single
     End Function
 
     ''' <summary>
@@ -156,7 +156,7 @@ Public Class BassFX
     ''' long as callbacks can arrive, because the garbage collector cannot see the native copy and
     ''' may collect it.
     ''' </summary>
-    <System.Runtime.InteropServices.DllImport("bass_fx.dll")> Shared Function BASS_FX_BPM_CallbackSet(ByVal handle As Integer, ByVal proc As [BPM_Callback], ByVal period As Single, ByVal MinMaxBPM As Integer, ByVal flags As Integer) As Integer
+    <System.Runtime.InteropServices.DllImport("bass_fx.dll")> Shared Function BASS_FX_BPM_CallbackSet(ByVal handle As Integer, ByVal proc As BPM_Callback, ByVal period As Single, ByVal MinMaxBPM As Integer, ByVal flags As Integer) As Integer
     End Function
 
     <System.Runtime.InteropServices.DllImport("bass_fx.dll")> Shared Function BASS_FX_BPM_CallbackReset(ByVal handle As Integer) As Integer
